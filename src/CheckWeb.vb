@@ -1,0 +1,3 @@
+Partial Class CheckWeb
+
+End Class
