@@ -1,0 +1,98 @@
+Imports System.Net
+Imports System.Reflection
+Imports System.Reflection.Emit
+
+' The forms that these tests show share Mono's one X connection: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Class AutoUpdateTests
+    Implements IDisposable
+    Private ReadOnly Listener As New HttpListener
+    Private ReadOnly Served As New Dictionary(Of String, Byte())
+    Private ReadOnly Address As String
+    Private ReadOnly UpdateFile As String = "/" & Assembly.GetEntryAssembly().GetName().Name & "/Update.dat"
+    Private ReadOnly Updater As String = Path.Combine(Application.StartupPath, "autoupdate.exe")
+    Private ReadOnly Mark As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+
+    Public Sub New()
+        Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        Probe.Start()
+        Address = "http://127.0.0.1:" & CType(Probe.LocalEndpoint, IPEndPoint).Port & "/"
+        Probe.Stop()
+        Listener.Prefixes.Add(Address)
+        Listener.Start()
+        Call New Threading.Thread(AddressOf Serve) With {.IsBackground = True}.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Listener.Close()
+        File.Delete(Updater)
+        File.Delete(Mark)
+    End Sub
+
+    Private Sub Serve()
+        Try
+            Do
+                Dim Context As HttpListenerContext = Listener.GetContext()
+                Dim Body As Byte() = Nothing
+                If Served.TryGetValue(Context.Request.Url.AbsolutePath, Body) Then
+                    Context.Response.OutputStream.Write(Body, 0, Body.Length)
+                Else
+                    Context.Response.StatusCode = 404
+                End If
+                Context.Response.Close()
+            Loop
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ' A managed program that writes its arguments to Mark and ends.
+    Private Function MarkingProgram() As Byte()
+        Dim Folder As String = Path.GetDirectoryName(Mark)
+        Dim Name As String = IO.Path.GetFileName(Mark) & ".exe"
+        Dim Builder As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("marker"), AssemblyBuilderAccess.Save, Folder)
+        Dim Program As TypeBuilder = Builder.DefineDynamicModule("marker", Name).DefineType("Marker")
+        Dim Main As MethodBuilder = Program.DefineMethod("Main", MethodAttributes.Public Or MethodAttributes.Static, Nothing, {GetType(String())})
+        Dim IL As ILGenerator = Main.GetILGenerator()
+        IL.Emit(OpCodes.Ldstr, Mark)
+        IL.Emit(OpCodes.Ldarg_0)
+        IL.Emit(OpCodes.Call, GetType(File).GetMethod("WriteAllLines", {GetType(String), GetType(String())}))
+        IL.Emit(OpCodes.Ret)
+        Program.CreateType()
+        Builder.SetEntryPoint(Main)
+        Builder.Save(Name)
+        MarkingProgram = File.ReadAllBytes(Path.Combine(Folder, Name))
+        File.Delete(Path.Combine(Folder, Name))
+    End Function
+
+    <Fact>
+    Public Sub NoUpdateForTheSameVersion()
+        Served(UpdateFile) = Text.Encoding.UTF8.GetBytes(Application.ProductVersion & "|a|b")
+        Dim CommandLine As String = Nothing
+        Assert.False(AutoUpdate.Check(CommandLine, Address, False))
+        Assert.False(File.Exists(Updater))
+    End Sub
+
+    <Fact>
+    Public Sub AHigherVersionStartsTheUpdater()
+        Served(UpdateFile) = Text.Encoding.UTF8.GetBytes(Application.ProductVersion & ".1|a|b")
+        Served("/autoupdate.udp") = MarkingProgram()
+        Dim CommandLine As String = Nothing
+        Assert.True(AutoUpdate.Check(CommandLine, Address, True))
+        Assert.Equal(Served("/autoupdate.udp"), File.ReadAllBytes(Updater))
+        Dim Waited As Integer = 0
+        Do Until File.Exists(Mark) OrElse Waited > 100
+            Threading.Thread.Sleep(100)
+            Waited += 1
+        Loop
+        Assert.StartsWith(Application.ExecutablePath & "|" & Address & UpdateFile.Substring(1, UpdateFile.Length - 11) & "|a|b|&**#@!|", Join(File.ReadAllLines(Mark), " "))
+    End Sub
+
+    <Fact>
+    Public Sub NoServerCountsAsChecked()
+        Listener.Close()
+        Dim CommandLine As String = Nothing
+        Assert.True(AutoUpdate.Check(CommandLine, Address, False))
+        Assert.False(File.Exists(Updater))
+    End Sub
+End Class
