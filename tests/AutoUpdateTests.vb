@@ -10,7 +10,8 @@ Public Class AutoUpdateTests
     Private ReadOnly Listener As New HttpListener
     Private ReadOnly Served As New Dictionary(Of String, Byte())
     Private ReadOnly Address As String
-    Private ReadOnly UpdateFile As String = "/" & Assembly.GetEntryAssembly().GetName().Name & "/Update.dat"
+    Private Shared ReadOnly Program As String = Assembly.GetEntryAssembly().GetName().Name
+    Private ReadOnly UpdateFile As String = "/" & Program & "/Update.dat"
     Private ReadOnly Updater As String = Path.Combine(Application.StartupPath, "autoupdate.exe")
     Private ReadOnly Mark As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
 
@@ -49,16 +50,16 @@ Public Class AutoUpdateTests
     ' A managed program that writes its arguments to Mark and ends.
     Private Function MarkingProgram() As Byte()
         Dim Folder As String = Path.GetDirectoryName(Mark)
-        Dim Name As String = IO.Path.GetFileName(Mark) & ".exe"
+        Dim Name As String = Path.GetFileName(Mark) & ".exe"
         Dim Builder As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("marker"), AssemblyBuilderAccess.Save, Folder)
-        Dim Program As TypeBuilder = Builder.DefineDynamicModule("marker", Name).DefineType("Marker")
-        Dim Main As MethodBuilder = Program.DefineMethod("Main", MethodAttributes.Public Or MethodAttributes.Static, Nothing, {GetType(String())})
+        Dim Marker As TypeBuilder = Builder.DefineDynamicModule("marker", Name).DefineType("Marker")
+        Dim Main As MethodBuilder = Marker.DefineMethod("Main", MethodAttributes.Public Or MethodAttributes.Static, Nothing, {GetType(String())})
         Dim IL As ILGenerator = Main.GetILGenerator()
         IL.Emit(OpCodes.Ldstr, Mark)
         IL.Emit(OpCodes.Ldarg_0)
         IL.Emit(OpCodes.Call, GetType(File).GetMethod("WriteAllLines", {GetType(String), GetType(String())}))
         IL.Emit(OpCodes.Ret)
-        Program.CreateType()
+        Marker.CreateType()
         Builder.SetEntryPoint(Main)
         Builder.Save(Name)
         MarkingProgram = File.ReadAllBytes(Path.Combine(Folder, Name))
@@ -85,7 +86,7 @@ Public Class AutoUpdateTests
             Threading.Thread.Sleep(100)
             Waited += 1
         Loop
-        Assert.StartsWith(Application.ExecutablePath & "|" & Address & UpdateFile.Substring(1, UpdateFile.Length - 11) & "|a|b|&**#@!|", Join(File.ReadAllLines(Mark), " "))
+        Assert.StartsWith(Application.ExecutablePath & "|" & Address & Program & "/|a|b|&**#@!|", Join(File.ReadAllLines(Mark), " "))
     End Sub
 
     <Fact>
