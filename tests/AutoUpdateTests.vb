@@ -9,17 +9,13 @@ Public Class AutoUpdateTests
     Implements IDisposable
     Private ReadOnly Listener As New HttpListener
     Private ReadOnly Served As New Dictionary(Of String, Byte())
-    Private ReadOnly Address As String
+    Private ReadOnly Address As String = "http://127.0.0.1:" & FreePort() & "/"
     Private Shared ReadOnly Program As String = Assembly.GetEntryAssembly().GetName().Name
     Private ReadOnly UpdateFile As String = "/" & Program & "/Update.dat"
     Private ReadOnly Updater As String = Path.Combine(Application.StartupPath, "autoupdate.exe")
     Private ReadOnly Mark As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
 
     Public Sub New()
-        Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        Probe.Start()
-        Address = "http://127.0.0.1:" & CType(Probe.LocalEndpoint, IPEndPoint).Port & "/"
-        Probe.Stop()
         Listener.Prefixes.Add(Address)
         Listener.Start()
         Call New Threading.Thread(AddressOf Serve) With {.IsBackground = True}.Start()
@@ -81,11 +77,7 @@ Public Class AutoUpdateTests
         Dim CommandLine As String = Nothing
         Assert.True(AutoUpdate.Check(CommandLine, Address, True))
         Assert.Equal(Served("/autoupdate.udp"), File.ReadAllBytes(Updater))
-        Dim Waited As Integer = 0
-        Do Until File.Exists(Mark) OrElse Waited > 100
-            Threading.Thread.Sleep(100)
-            Waited += 1
-        Loop
+        WaitUntil(Function() File.Exists(Mark))
         Assert.StartsWith(Application.ExecutablePath & "|" & Address & Program & "/|a|b|&**#@!|", Join(File.ReadAllLines(Mark), " "))
     End Sub
 

@@ -1,19 +1,10 @@
-Imports System.Net
-
 Public Class FileTransferTests
     Implements IDisposable
     Private ReadOnly Handle As New DbHandle
     Private ReadOnly Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
     Private ReadOnly Stored As String = Path.Combine(Folder, "server")
-    Private ReadOnly Port As Integer
+    Private ReadOnly Port As Integer = FreePort()
     Private Server As Process
-
-    Public Sub New()
-        Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        Probe.Start()
-        Port = CType(Probe.LocalEndpoint, IPEndPoint).Port
-        Probe.Stop()
-    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Server IsNot Nothing Then Server.Kill()
@@ -24,11 +15,7 @@ Public Class FileTransferTests
     Public Sub SendsAFileToTheServerAndFetchesItBack()
         Server = Process.Start(Path.Combine(Path.GetDirectoryName(GetType(FileTransferTests).Assembly.Location), "FileTransServer.exe"), Port & " FileService """ & Stored & """")
         Dim Client As New TransComponent.FileTransClient With {.Port = Port, .ServerClassName = "FileService", .Serveripadr = "127.0.0.1"}
-        Dim Waited As Integer = 0
-        Do Until Client.ConnetServer("") OrElse Waited > 100
-            Threading.Thread.Sleep(100)
-            Waited += 1
-        Loop
+        WaitUntil(Function() Client.ConnetServer(""))
         Dim Bytes(250000) As Byte
         Call New Random(7).NextBytes(Bytes)
         Dim Local As String = Path.Combine(Folder, "合同.doc")

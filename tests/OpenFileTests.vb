@@ -36,11 +36,7 @@ Public Class OpenFileTests
         Process.Start("chmod", "+x """ & Program & """").WaitForExit()
         Handle.OpenFileNoWait(Program)
         Assert.False(File.Exists(Log))
-        Dim Waited As Integer = 0
-        Do Until File.Exists(Log) OrElse Waited > 100
-            Threading.Thread.Sleep(100)
-            Waited += 1
-        Loop
+        WaitUntil(Function() File.Exists(Log))
         Assert.True(File.Exists(Log))
     End Sub
 End Class
