@@ -34,11 +34,17 @@ Public Class AutoUpdate
             objStreamReader = New IO.StreamReader(objFriendWebClient.OpenRead(UpdatePath & FileName))
             DirInfo = objStreamReader.ReadToEnd()
             objStreamReader.Close()
-            If DirInfo = "" Then Exit Function
+            If DirInfo = "" Then
+                DoCheck.Close()
+                DoCheck.Dispose()
+                Exit Function
+            End If
             Dim DirInfoArr() As String
             Dim ParStr As String
             DirInfoArr = Split(DirInfo, "|")
-            If DirInfoArr(0) > Application.ProductVersion Then
+            ' Compared as version numbers, so 1.0.10 is newer than 1.0.9. Only the leading numbers of
+            ' the product version count: a suffix such as "-beta" or "+build" is left out.
+            If New Version(DirInfoArr(0)) > New Version(Text.RegularExpressions.Regex.Match(Application.ProductVersion, "^\d+(\.\d+)+").Value) Then
                 '要更新
                 If mShow = False Then
                     If MsgBox("服务器上有新的版本,是否升级?", vbQuestion + vbYesNo, "自动升级") = vbYes Then
@@ -62,6 +68,8 @@ Public Class AutoUpdate
                     DoCheck.Hide()
                     MsgBox("你计算机上安装的是最新的版本!", vbInformation)
                 End If
+                DoCheck.Close()
+                DoCheck.Dispose()
             End If
             Exit Function
         Catch Err As Exception

@@ -371,7 +371,7 @@ Public Class DbHandle
         myfile.ServerClassName = ServerClassName
         myfile.Tempsize = 1024 * 10 * 10
         myfile.Serveripadr = Serveripadr
-        myfile.Type = TransComponent.FileTransClient.trType.Upload
+        myfile.Type = TransComponent.FileTransClient.trType.Download
         If myfile.ConnetServer("") = True Then
             '下载
             myfile.GetFile(RomotFile, RemoteFullFileName, LocalFile, LocalFullFileName)
@@ -803,6 +803,9 @@ Public Class DbHandle
         Try
             Dim sb As New StringBuilder()
             Dim buffer As Byte() = New Byte(4096) {}
+            ' One decoder for all chunks keeps a character that is split between two chunks whole.
+            Dim decoder As Decoder = Encoding.UTF8.GetDecoder()
+            Dim chars As Char() = New Char(Encoding.UTF8.GetMaxCharCount(buffer.Length)) {}
             Dim zipByte As Byte() = Convert.FromBase64String(Source)
 
             Dim unzipCount As Integer = 0
@@ -813,7 +816,7 @@ Public Class DbHandle
                     Exit Do
                 Else
                     unzipCount += count
-                    sb.Append(Encoding.UTF8.GetString(buffer, 0, count))
+                    sb.Append(chars, 0, decoder.GetChars(buffer, 0, count, chars, 0))
                 End If
             Loop
             s.Close()

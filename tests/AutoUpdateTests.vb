@@ -1,6 +1,7 @@
 Imports System.Net
 Imports System.Reflection
 Imports System.Reflection.Emit
+Imports System.Threading.Tasks
 
 ' The forms that these tests show share Mono's one X connection: one test at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -11,6 +12,8 @@ Public Class AutoUpdateTests
     Private ReadOnly Served As New Dictionary(Of String, Byte())
     Private ReadOnly Address As String = "http://127.0.0.1:" & FreePort() & "/"
     Private Shared ReadOnly Program As String = Assembly.GetEntryAssembly().GetName().Name
+    ' The test host's product version in numbers, as Check compares it, such as 18.7.0 for 18.7.0-release-26423-113.
+    Private Shared ReadOnly Installed As String = Text.RegularExpressions.Regex.Match(Application.ProductVersion, "^\d+(\.\d+)+").Value
     Private ReadOnly UpdateFile As String = "/" & Program & "/Update.dat"
     Private ReadOnly Updater As String = Path.Combine(Application.StartupPath, "autoupdate.exe")
     Private ReadOnly Mark As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
@@ -63,16 +66,22 @@ Public Class AutoUpdateTests
     End Function
 
     <Fact>
-    Public Sub NoUpdateForTheSameVersion()
-        Served(UpdateFile) = Text.Encoding.UTF8.GetBytes(Application.ProductVersion & "|a|b")
-        Dim CommandLine As String = Nothing
-        Assert.False(AutoUpdate.Check(CommandLine, Address, False))
-        Assert.False(File.Exists(Updater))
+    Public Sub NoUpdateForTheSameOrAnOlderVersion()
+        ' 9.9 is older than the test host's version (18.x) but comes after it as text.
+        For Each Offered As String In {Installed, "9.9"}
+            Served(UpdateFile) = Text.Encoding.UTF8.GetBytes(Offered & "|a|b")
+            Dim CommandLine As String = Nothing
+            ' On a thread of its own, so that asking the user to update fails the test instead of hanging it.
+            Dim Checking As Task(Of Boolean) = Task.Run(Function() AutoUpdate.Check(CommandLine, Address, False))
+            Assert.True(Checking.Wait(10000), "Check asks whether to update to " & Offered)
+            Assert.False(Checking.Result)
+            Assert.False(File.Exists(Updater))
+        Next
     End Sub
 
     <Fact>
     Public Sub AHigherVersionStartsTheUpdater()
-        Served(UpdateFile) = Text.Encoding.UTF8.GetBytes(Application.ProductVersion & ".1|a|b")
+        Served(UpdateFile) = Text.Encoding.UTF8.GetBytes(Installed & ".1|a|b")
         Served("/autoupdate.udp") = MarkingProgram()
         Dim CommandLine As String = Nothing
         Assert.True(AutoUpdate.Check(CommandLine, Address, True))

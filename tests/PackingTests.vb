@@ -60,6 +60,9 @@ Public Class PackingTests
     Public Sub StringPacksAndUnpacks()
         Dim Packed As String = Handle.CompressString("金额 1234.5")
         Assert.Equal("金额 1234.5", Handle.DeCompressString(Packed))
+        ' 3 bytes a character, so characters fall across the 4097-byte chunks that are read back.
+        Dim Text As String = StrDup(3000, "金")
+        Assert.Equal(Text, Handle.DeCompressString(Handle.CompressString(Text)))
     End Sub
 
     <Fact>

@@ -8,12 +8,14 @@ Imports System.Runtime.Remoting.Channels.Tcp
 Public Class FileTransClient
     Public Enum trType
         Upload
+        Download
     End Enum
 
     Public Port As Integer
     Public ServerClassName As String
     Public Tempsize As Integer
     Public Serveripadr As String
+    ' Which way this connection moves files: SendFile needs Upload, GetFile needs Download.
     Public [Type] As trType
     Private Service As FileTransService
 
@@ -31,6 +33,7 @@ Public Class FileTransClient
     End Function
 
     Public Sub SendFile(ByVal LocalFullFileName As String, ByVal RemoteFullFileName As String)
+        If [Type] <> trType.Upload Then Throw New InvalidOperationException("This connection is set up for download, not upload.")
         Dim Data(Tempsize - 1) As Byte
         Dim Count As Integer
         Dim Append As Boolean = False
@@ -45,6 +48,7 @@ Public Class FileTransClient
 
     Public Sub GetFile(ByVal RemoteFileName As String, ByVal RemoteFullFileName As String, _
                        ByVal LocalFileName As String, ByVal LocalFullFileName As String)
+        If [Type] <> trType.Download Then Throw New InvalidOperationException("This connection is set up for upload, not download.")
         Dim Offset As Long = 0
         Dim Data() As Byte = Service.ReadChunk(RemoteFullFileName, Offset, Tempsize)
         Using Local As New IO.FileStream(LocalFullFileName, IO.FileMode.Create)
