@@ -8,7 +8,6 @@ Public Class AutoUpdate
         Dim FileName As String
         Dim SplitStr As String
         Dim DialogResults As Boolean
-        Dim e As Exception
         '设定文件的地址
         If mShow Then
             DoCheck.Show()
@@ -72,8 +71,7 @@ Public Class AutoUpdate
                 DoCheck.Dispose()
             End If
             Exit Function
-        Catch Err As Exception
-            e = Err
+        Catch e As Exception
             DoCheck.Close()
             DoCheck.Dispose()
             Check = True
