@@ -388,12 +388,10 @@ Public Class DbHandle
     Public Function TransNumericToChineseCapital(ByVal Numeric As Decimal, ByVal Length As Integer) As String
         Dim FNum As String = ""
         Dim FNumSub As String = ""
-        Dim FNumLen As Integer
         Dim FZero As Boolean
         Dim I, J, K As Integer
         Dim Temp As String
         Dim FSp As Boolean
-        Dim Result As String
         For I = 1 To Length - 1
             FNum = FNum + "#"
         Next
@@ -517,18 +515,16 @@ Public Class DbHandle
                 FZero = True
             End If
         Next I
-        Result = FNumSub
-        Return Result
+        Return FNumSub
     End Function
     '
     '中文大写金额数字转换
     '
     Private Function CaclNumber(ByVal Px As String) As String
-        Dim FRtnVal, FTempVal As String
+        Dim FRtnVal As String
         FRtnVal = ""
-        FTempVal = Px
         ' "0" has no case and yields "", so zeros are written only by the caller's 零/元/万 logic.
-        Select Case FTempVal
+        Select Case Px
             Case " "
                 FRtnVal = "零"
             Case "1"
@@ -557,29 +553,28 @@ Public Class DbHandle
     '中文大写金额辅助符号转换
     '
     Private Function CaclFs(ByVal Px As String) As String
-        Dim FRtnVal, FTempVal As String
+        Dim FRtnVal As String
         FRtnVal = ""
-        FTempVal = Px
-        Select Case FTempVal
-            Case CStr(1)
+        Select Case Px
+            Case "1"
                 FRtnVal = "分"
-            Case CStr(2)
+            Case "2"
                 FRtnVal = "角"
-            Case CStr(3)
+            Case "3"
                 FRtnVal = "元"
-            Case CStr(4)
+            Case "4"
                 FRtnVal = "拾"
-            Case CStr(5)
+            Case "5"
                 FRtnVal = "佰"
-            Case CStr(6)
+            Case "6"
                 FRtnVal = "仟"
-            Case CStr(7)
+            Case "7"
                 FRtnVal = "万"
-            Case CStr(8)
+            Case "8"
                 FRtnVal = "拾"
-            Case CStr(9)
+            Case "9"
                 FRtnVal = "佰"
-            Case CStr(10)
+            Case "10"
                 FRtnVal = "仟"
         End Select
         Return FRtnVal
