@@ -55,7 +55,6 @@ Public Class Commom
             Dim temBuffer As Byte() = New Byte(4096) {}
 
             Dim compressed As Byte() = Convert.FromBase64String(Source)
-            Dim totalLength As Integer = 0
 
             Dim ZipStream As Stream = New System.IO.Compression.GZipStream(New MemoryStream(compressed), System.IO.Compression.CompressionMode.Decompress)
 
@@ -66,7 +65,6 @@ Public Class Commom
                     Exit While
                 Else
 
-                    totalLength += Length
                     StrArray.Append(Text.Encoding.UTF8.GetString(temBuffer, 0, Length))
                 End If
             End While

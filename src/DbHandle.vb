@@ -88,7 +88,7 @@ Public Class DbHandle
                 Err.Raise(111, , "文件读取不正确!")
             End If
             '压缩
-            Dim zip As Object
+            Dim zip As GZipStream
             zip = New GZipStream(MS, CompressionMode.Compress, True)
             zip.Write(bytes, 0, bytes.Length)
             zip.Close()
@@ -103,7 +103,7 @@ Public Class DbHandle
     End Function
     '解压缩文件
     Public Function DecompressFile(ByVal data() As Byte, ByVal FileName As String) As Boolean
-        Dim i, k As Integer
+        Dim i As Integer
         Dim oFS As FileStream = Nothing
         Dim b() As Byte = New Byte(4) {}
         Try
@@ -133,10 +133,9 @@ Public Class DbHandle
                 Dim n As Integer = s.Read(tmpdata, i, 100)
                 If n = 0 Then Exit Do
                 i += n
-                k += n
             Loop
             oFS = New FileStream(FileName, FileMode.Create)
-            oFS.Write(tmpdata, 0, k)
+            oFS.Write(tmpdata, 0, i)
             oFS.Flush()
             ms1.Close()
             s.Close()
@@ -803,14 +802,12 @@ Public Class DbHandle
             Dim chars As Char() = New Char(Encoding.UTF8.GetMaxCharCount(buffer.Length)) {}
             Dim zipByte As Byte() = Convert.FromBase64String(Source)
 
-            Dim unzipCount As Integer = 0
             Dim s As Stream = New GZipStream(New MemoryStream(zipByte), CompressionMode.Decompress)
             Do
                 Dim count As Integer = s.Read(buffer, 0, buffer.Length)
                 If count <= 0 Then
                     Exit Do
                 Else
-                    unzipCount += count
                     sb.Append(chars, 0, decoder.GetChars(buffer, 0, count, chars, 0))
                 End If
             Loop
