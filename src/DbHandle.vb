@@ -361,9 +361,9 @@ Public Class DbHandle
     Public Sub DownFileFromServer(ByVal FileTransPort As Integer, ByVal ServerClassName As String, ByVal Serveripadr As String, _
                                 ByVal LocalFullFileName As String, ByVal RemoteFullFileName As String)
         Dim LocalFile As String
-        Dim RomotFile As String
+        Dim RemoteFile As String
         LocalFile = GetFileName(LocalFullFileName)
-        RomotFile = GetFileName(RemoteFullFileName)
+        RemoteFile = GetFileName(RemoteFullFileName)
 
         Dim myfile As New TransComponent.FileTransClient
         myfile.Port = FileTransPort
@@ -373,7 +373,7 @@ Public Class DbHandle
         myfile.Type = TransComponent.FileTransClient.trType.Download
         If myfile.ConnetServer("") = True Then
             '下载
-            myfile.GetFile(RomotFile, RemoteFullFileName, LocalFile, LocalFullFileName)
+            myfile.GetFile(RemoteFile, RemoteFullFileName, LocalFile, LocalFullFileName)
 
         End If
 
@@ -381,7 +381,7 @@ Public Class DbHandle
 #End Region
 #Region "  数值转换为中文大写字符串 "
     ''' <summary>
-    ''' Worked example: 1234.5 gives 壹仟贰佰叁拾肆元伍角整, and 1000000 gives 壹佰万元整. CaclFs has units only up
+    ''' Worked example: 1234.5 gives 壹仟贰佰叁拾肆元伍角整, and 1000000 gives 壹佰万元整. CalcFs has units only up
     ''' to index 10, so higher digits get no unit text.
     ''' </summary>
     Public Function TransNumericToChineseCapital(ByVal Numeric As Decimal, ByVal Length As Integer) As String
@@ -398,26 +398,26 @@ Public Class DbHandle
         Temp = Format(Numeric, FNum) '将小写金额转为字符
         ' Temp becomes the amount in fen with no decimal point. With the mask "#######0.00",
         ' 1234.5 gives "1234.50" and then "123450". For digit I, Len(Temp) - I + 1 is its unit
-        ' index for CaclFs: 1 is 分, 2 is 角, 3 is 元, and so on.
+        ' index for CalcFs: 1 is 分, 2 is 角, 3 is 元, and so on.
         Temp = LTrim(Mid(Temp, 1, Len(Temp) - 3) + Right(Temp, 2)) '去掉小数点并将分与角分开
         FNumSub = ""
         For I = 1 To Len(Temp)
             FZero = False
             If (Not FZero) And (I = 1) Then '将小写金额转换为中文大写,首行数字处理
                 If Len(Temp) > 3 Then
-                    FNumSub = FNumSub + CaclNumber(Mid(Temp, I, 1)) + CaclFs(CStr(Len(Temp) - I + 1))
+                    FNumSub = FNumSub + CalcNumber(Mid(Temp, I, 1)) + CalcFs(CStr(Len(Temp) - I + 1))
                 Else
                     ' Amounts under 10 yuan reach here. A leading zero, as in "050" for 0.50,
                     ' writes nothing, and the 角 branch continues from there.
                     If (Len(Temp) = 3) And (Mid(Temp, I, 1) <> "0") Then
                         If Right(Temp, 2) = "00" Then
-                            FNumSub = FNumSub + CaclNumber(Mid(Temp, I, 1)) + CaclFs(CStr(Len(Temp) - I + 1)) + "整"
+                            FNumSub = FNumSub + CalcNumber(Mid(Temp, I, 1)) + CalcFs(CStr(Len(Temp) - I + 1)) + "整"
                             I = Len(Temp)
                         ElseIf Left(Right(Temp, 2), 1) = "0" Then
-                            FNumSub = FNumSub + CaclNumber(Mid(Temp, I, 1)) + CaclFs(CStr(Len(Temp) - I + 1)) + "零"
+                            FNumSub = FNumSub + CalcNumber(Mid(Temp, I, 1)) + CalcFs(CStr(Len(Temp) - I + 1)) + "零"
                             I = Len(Temp) - 1
                         Else
-                            FNumSub = FNumSub + CaclNumber(Mid(Temp, I, 1)) + CaclFs(CStr(Len(Temp) - I + 1))
+                            FNumSub = FNumSub + CalcNumber(Mid(Temp, I, 1)) + CalcFs(CStr(Len(Temp) - I + 1))
                         End If
                     End If
                 End If
@@ -425,7 +425,7 @@ Public Class DbHandle
             End If
             If (Not FZero) And (I > 1) And (Len(Temp) - I > 2) Then '将小写金额转换为中文大写,4位以上数字处理
                 If Mid(Temp, I, 1) <> "0" Then
-                    FNumSub = FNumSub + CaclNumber(Mid(Temp, I, 1)) + CaclFs(CStr(Len(Temp) - I + 1))
+                    FNumSub = FNumSub + CalcNumber(Mid(Temp, I, 1)) + CalcFs(CStr(Len(Temp) - I + 1))
                 ElseIf Mid(Temp, I, 1) = "0" Then
                     ' FSp stays True when every digit from here through the 元 digit is zero.
                     FSp = True
@@ -482,7 +482,7 @@ Public Class DbHandle
                 If Mid(Temp, I, 1) = "0" Then
                     FNumSub = FNumSub + "元"
                 Else
-                    FNumSub = FNumSub + CaclNumber(Mid(Temp, I, 1)) + CaclFs(CStr(Len(Temp) - I + 1))
+                    FNumSub = FNumSub + CalcNumber(Mid(Temp, I, 1)) + CalcFs(CStr(Len(Temp) - I + 1))
                 End If
                 FZero = True
             End If
@@ -492,13 +492,13 @@ Public Class DbHandle
                         FNumSub = FNumSub + "整"
                         I = I + 1
                     ElseIf Mid(Temp, I, 1) <> "0" Then
-                        FNumSub = FNumSub + CaclNumber(Mid(Temp, I, 1)) + CaclFs(CStr(Len(Temp) - I + 1))
+                        FNumSub = FNumSub + CalcNumber(Mid(Temp, I, 1)) + CalcFs(CStr(Len(Temp) - I + 1))
                     Else
                         FNumSub = FNumSub + "零"
                     End If
                 Else
                     If Mid(Temp, I, 1) <> "0" Then
-                        FNumSub = FNumSub + CaclNumber(Mid(Temp, I, 1)) + CaclFs(CStr(Len(Temp) - I + 1))
+                        FNumSub = FNumSub + CalcNumber(Mid(Temp, I, 1)) + CalcFs(CStr(Len(Temp) - I + 1))
                     ElseIf (Mid(Temp, I, 1) = "0") And (Mid(Temp, I - 1, 1) <> "0") Then
                         FNumSub = FNumSub + "零"
                     End If
@@ -509,7 +509,7 @@ Public Class DbHandle
                 If Mid(Temp, I, 1) = "0" Then
                     FNumSub = FNumSub + "整"
                 Else
-                    FNumSub = FNumSub + CaclNumber(Mid(Temp, I, 1)) + CaclFs(CStr(Len(Temp) - I + 1))
+                    FNumSub = FNumSub + CalcNumber(Mid(Temp, I, 1)) + CalcFs(CStr(Len(Temp) - I + 1))
                 End If
                 FZero = True
             End If
@@ -519,7 +519,7 @@ Public Class DbHandle
     '
     '中文大写金额数字转换
     '
-    Private Function CaclNumber(ByVal Px As String) As String
+    Private Function CalcNumber(ByVal Px As String) As String
         Dim FRtnVal As String
         FRtnVal = ""
         ' "0" has no case and yields "", so zeros are written only by the caller's 零/元/万 logic.
@@ -551,7 +551,7 @@ Public Class DbHandle
     '
     '中文大写金额辅助符号转换
     '
-    Private Function CaclFs(ByVal Px As String) As String
+    Private Function CalcFs(ByVal Px As String) As String
         Dim FRtnVal As String
         FRtnVal = ""
         Select Case Px
