@@ -4,7 +4,7 @@ Public Class AutoUpdate
         Dim AppPath As String '更新软件的地址
         Dim UpdatePath As String
         Dim DoCheck As New CheckWeb
-        Dim DirInfo As String '发过来的版本文字信息
+        Dim VersionInfo As String '发过来的版本文字信息
         Dim FileName As String
         Dim SplitStr As String
         Dim DialogResults As Boolean
@@ -28,22 +28,22 @@ Public Class AutoUpdate
         End If
         Check = False
         Try
-            Dim objFriendWebClient As New System.Net.WebClient
+            Dim objWebClient As New System.Net.WebClient
             Dim objStreamReader As IO.StreamReader
-            objStreamReader = New IO.StreamReader(objFriendWebClient.OpenRead(UpdatePath & FileName))
-            DirInfo = objStreamReader.ReadToEnd()
+            objStreamReader = New IO.StreamReader(objWebClient.OpenRead(UpdatePath & FileName))
+            VersionInfo = objStreamReader.ReadToEnd()
             objStreamReader.Close()
-            If DirInfo = "" Then
+            If VersionInfo = "" Then
                 DoCheck.Close()
                 DoCheck.Dispose()
                 Exit Function
             End If
-            Dim DirInfoArr() As String
+            Dim VersionInfoArr() As String
             Dim ParStr As String
-            DirInfoArr = Split(DirInfo, "|")
+            VersionInfoArr = Split(VersionInfo, "|")
             ' Compared as version numbers, so 1.0.10 is newer than 1.0.9. Only the leading numbers of
             ' the product version count: a suffix such as "-beta" or "+build" is left out.
-            If New Version(DirInfoArr(0)) > New Version(Text.RegularExpressions.Regex.Match(Application.ProductVersion, "^\d+(\.\d+)+").Value) Then
+            If New Version(VersionInfoArr(0)) > New Version(Text.RegularExpressions.Regex.Match(Application.ProductVersion, "^\d+(\.\d+)+").Value) Then
                 '要更新
                 If mShow = False Then
                     If MsgBox("服务器上有新的版本,是否升级?", vbQuestion + vbYesNo, "自动升级") = vbYes Then
@@ -55,8 +55,8 @@ Public Class AutoUpdate
                     DialogResults = True
                 End If
                 If DialogResults Then
-                    ParStr = Application.ExecutablePath & "|" & UpdatePath & "|" & DirInfoArr(1) & "|" & DirInfoArr(2) & "|" & SplitStr & "|" & Command()
-                    objFriendWebClient.DownloadFile(RemotePath & "autoupdate.udp", Application.StartupPath & "\autoupdate.exe")
+                    ParStr = Application.ExecutablePath & "|" & UpdatePath & "|" & VersionInfoArr(1) & "|" & VersionInfoArr(2) & "|" & SplitStr & "|" & Command()
+                    objWebClient.DownloadFile(RemotePath & "autoupdate.udp", Application.StartupPath & "\autoupdate.exe")
                     DoCheck.Close()
                     DoCheck.Dispose()
                     System.Diagnostics.Process.Start(Application.StartupPath & "\autoupdate.exe", ParStr)
